@@ -1,4 +1,4 @@
-<%@ Page Language="VB" AutoEventWireup="false" CodeFile="duo.aspx.vb" Inherits="passwords_auth_duo" EnableSessionState="True" ViewStateEncryptionMode="Always" %>
+<%@ Page Language="VB" AutoEventWireup="false" CodeBehind="duo.aspx.vb" Inherits="passwords_auth_duo" EnableSessionState="True" ViewStateEncryptionMode="Always" %>
 
 <!DOCTYPE html>
 
@@ -31,6 +31,8 @@
 
                 hiddenField.value = id;
             }
+            function SendPushButton_Click() { __doPostBack('<%= SendPushButton2.UniqueID %>', ''); }
+            function PasscodeButton_Click() { __doPostBack('<%= btnLoginAfterPasscode.UniqueID %>', ''); }
             //]]>
         </script>
     </telerik:RadCodeBlock>
@@ -164,6 +166,7 @@
                                                     <asp:LinkButton ID="SendSMSButton" runat="server" CssClass="stLink2" Text="Send SMS" />&nbsp;
                                                     <asp:LinkButton ID="SendPhoneCall" runat="server" CssClass="stLink2" Text="Call Phone" />
             <br /><br /><br />
+            <asp:Label ID="DeviceName" runat="server" />
             <div id="devicesList" runat="server" style="padding-left: 20px;">
                                                         </div>
             <br /><br /><br />
