@@ -119,7 +119,7 @@ Partial Class passwords_auth_duo
     Protected Sub Timer_Tick(sender As Object, e As EventArgs) Handles Timer1.Tick, Timer2.Tick, Timer3.Tick
         Dim res = DuoCall("GET", "/auth/v2/auth_status", Params("txid", txid.Text))
         If res IsNot Nothing AndAlso res("result") = "waiting" Then
-            StatusLabel.Text = "Status: " & res("status_msg")
+            ShowResult(res)
             Return
         End If
         Timer1.Enabled = False
